@@ -392,7 +392,7 @@ Public Class frmEOY
                             ' Items whose quantity and free quantity add up to zero get no opening
                             ' row. They are written with Size '<NA>' and cost center 1.
                             If Balance + FreeBalance <> 0 Then
-                                sql = "INSERT INTO [" & DestDB & "].[dbo].[tblStockHistory]([StockHisId],[VchType],[ParentVoucher],[VchDate],[RefId],[ItemID]" & strSerialNo & "," & QtyIn & "," & FreeQtyIn & ",[PRate],[SRate],[CRate],[MRP],[ExpDate],[Size],[CostCenterId],[VchTypeID],[PValue]) VALUES(" & SalesManId & ",'" & "Opening" & "','" & "Opening" & "','" & dtpFyStartDate.Value & "'," & dr("ItemID") & "," & dr("ItemID") & SerialNo & "," & Balance & "," & FreeBalance & "," & Val(dr("PRate")) & "," & Val(dr("SRate")) & "," & Val(dr("CRate")) & "," & Val(dr("MRP")) & "," & "'','<NA>',1,0," & Val(dr("Value")) & ")"
+                                sql = "INSERT INTO [" & DestDB & "].[dbo].[tblStockHistory]([StockHisId],[VchType],[ParentVoucher],[VchDate],[RefId],[ItemID]" & strSerialNo & "," & QtyIn & "," & FreeQtyIn & ",[PRate],[SRate],[CRate],[MRP],[ExpDate],[Size],[CostCenterId],[VchTypeID],[PValue]) VALUES(" & SalesManId & ",'" & "Opening" & "','" & "Opening" & "','" & dtpFyStartDate.Value & "'," & dr("ItemID") & "," & dr("ItemID") & SerialNo & "," & Math.Abs(Balance) & "," & Math.Abs(FreeBalance) & "," & Val(dr("PRate")) & "," & Val(dr("SRate")) & "," & Val(dr("CRate")) & "," & Val(dr("MRP")) & "," & "'','<NA>',1,0," & Val(dr("Value")) & ")"
                                 server.ExecuteQuery(sql)
                                 SalesManId = SalesManId + 1
                                 Application.DoEvents()
@@ -450,11 +450,14 @@ Public Class frmEOY
                                     Dim OBalM As Integer = db.GetID("SELECT [LedgerID] FROM [" & SourceDB & "].[dbo].[tblLedger] WHERE [LedgerName]='OPENING BALANCE'")
                                     Dim DrLID, CrLID As Integer
                                     ' A Cr-type ledger is credited and the OPENING BALANCE ledger
-                                    ' debited; any other type is the reverse. The OPENING BALANCE
+                                    ' debited, with the balance negated so that a credit balance
+                                    ' stays one; any other type is the reverse. The OPENING BALANCE
                                     ' ledger is looked up by name in the source database.
+                                    Dim Amount As Double = Val(ldr("Balance"))
                                     If dr("Type") = "Cr" Then
                                         DrLID = OBalM
                                         CrLID = OBalL
+                                        Amount = -Amount
                                     Else
                                         CrLID = OBalM
                                         DrLID = OBalL
@@ -465,10 +468,10 @@ Public Class frmEOY
                                     ' dated the day after the old year's end. For example, AmountD
                                     ' 1000 and AmountC 400 give 600 on each row, dated 01-Jan-2025
                                     ' when the year ended on 31-Dec-2024.
-                                    sql = "INSERT INTO [" & DestDB & "].[dbo].[tblAccounts] ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[AmountD],[VchId],[Set],[SalesManID],[Narration],[CostCenterId]) VALUES(" & SalesManId & "," & "''" & "," & "'" & "OpeningBalance" & "'," & "'" & "OpeningBalance" & "'," & "'" & FyEndDate.Date.AddDays(1) & "'," & DrLID & "," & "'Dr'" & "," & CrLID & "," & "'" & "Opening Balance" & "'," & Val(ldr("Balance")) & "," & OBalL & ",0,0,'',1)"
+                                    sql = "INSERT INTO [" & DestDB & "].[dbo].[tblAccounts] ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[AmountD],[VchId],[Set],[SalesManID],[Narration],[CostCenterId]) VALUES(" & SalesManId & "," & "''" & "," & "'" & "OpeningBalance" & "'," & "'" & "OpeningBalance" & "'," & "'" & FyEndDate.Date.AddDays(1) & "'," & DrLID & "," & "'Dr'" & "," & CrLID & "," & "'" & "Opening Balance" & "'," & Amount & "," & OBalL & ",0,0,'',1)"
                                     server.ExecuteQuery(sql)
                                     SalesManId = db.GetMaxID("[AccountID]", "[tblAccounts]")
-                                    sql = "INSERT INTO [" & DestDB & "].[dbo].[tblAccounts] ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[AmountC],[VchId],[Set],[SalesManID],[Narration],[CostCenterId]) VALUES(" & SalesManId & "," & "''" & "," & "'" & "OpeningBalance" & "'," & "'" & "OpeningBalance" & "'," & "'" & FyEndDate.Date.AddDays(1) & "'," & CrLID & "," & "'Cr'" & "," & DrLID & "," & "'" & "Opening Balance" & "'," & Val(ldr("Balance")) & "," & OBalL & ",0,0,'',1)"
+                                    sql = "INSERT INTO [" & DestDB & "].[dbo].[tblAccounts] ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[AmountC],[VchId],[Set],[SalesManID],[Narration],[CostCenterId]) VALUES(" & SalesManId & "," & "''" & "," & "'" & "OpeningBalance" & "'," & "'" & "OpeningBalance" & "'," & "'" & FyEndDate.Date.AddDays(1) & "'," & CrLID & "," & "'Cr'" & "," & DrLID & "," & "'" & "Opening Balance" & "'," & Amount & "," & OBalL & ",0,0,'',1)"
                                     server.ExecuteQuery(sql)
                                 End If
                             End If
