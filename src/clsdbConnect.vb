@@ -27,7 +27,8 @@ Public Class clsdbConnect
         Try
             Dim da As New SqlClient.SqlDataAdapter(sql, ConStr)
             da.Fill(ds.Tables(0))
-        Catch ex As Exception When ShowError
+        Catch ex As Exception
+            If ShowError = False Then Throw
             MsgBox(ex.Message)
         End Try
         Return ds

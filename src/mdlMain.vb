@@ -58,7 +58,8 @@ Module mdlMain
         For Each sql As String In Text.RegularExpressions.Regex.Split(script, "^GO\s*$", Text.RegularExpressions.RegexOptions.Multiline)
             Try
                 If sql.Trim <> "" Then db.ExecuteQuery(sql)
-            Catch ex As Exception When StopOnError = False
+            Catch ex As Exception
+                If StopOnError Then Throw
             End Try
         Next
         If ShowMessage Then MsgBox("Database updated")
