@@ -13,19 +13,22 @@ Public Class clsdbConnect
         ConStr = csb.ConnectionString
     End Sub
 
-    ''' <summary>Runs a statement and returns the rows it affected.</summary>
-    Public Function ExecuteQuery(ByVal sql As String) As Integer
+    ''' <summary>Runs a statement with its parameters and returns the rows it affected.</summary>
+    Public Function ExecuteQuery(ByVal sql As String, ByVal ParamArray values() As SqlClient.SqlParameter) As Integer
         Using con As New SqlClient.SqlConnection(ConStr)
             con.Open()
-            Return New SqlClient.SqlCommand(sql, con).ExecuteNonQuery()
+            Dim cmd As New SqlClient.SqlCommand(sql, con)
+            cmd.Parameters.AddRange(values)
+            Return cmd.ExecuteNonQuery()
         End Using
     End Function
 
-    Public Function ExcuteSelectQuery(ByVal sql As String, ByVal ShowError As Boolean) As DataSet
+    Public Function ExcuteSelectQuery(ByVal sql As String, ByVal ShowError As Boolean, ByVal ParamArray values() As SqlClient.SqlParameter) As DataSet
         Dim ds As New DataSet
         ds.Tables.Add()
         Try
             Dim da As New SqlClient.SqlDataAdapter(sql, ConStr)
+            da.SelectCommand.Parameters.AddRange(values)
             da.Fill(ds.Tables(0))
         Catch ex As Exception
             If ShowError = False Then Throw

@@ -44,12 +44,14 @@ Public Class frmEOY
                     Exit Sub
                 Else
                     mdlMain.UpdateDB(False, DestDb, False)
-                    MigrateData(SourceDb, DestDb)
+                    ErrFlag = MigrateData(SourceDb, DestDb)
                     If chkSplitData.Checked = True Then
                         ' SplitData copies transactions dated on or after the split date.
                         ' MigrateData has already capped the opening balances just before that
                         ' date, so the two must use the same split date.
-                        SplitData(SourceDb, DestDb)
+                        If SplitData(SourceDb, DestDb) Then
+                            ErrFlag = True
+                        End If
                     End If
 
                     If ErrFlag = False Then
@@ -167,9 +169,9 @@ Public Class frmEOY
             Dim server As New clsServerConnect
             ' Cut-off for carried balances. Normally it is the old year's end; with Split Data it
             ' becomes 23:59:59 on the day before the split date, so nothing is counted twice. For
-            ' example, a split date of 01-Jan-2025 gives 31-Dec-2024 23:59:59: stock dated before
-            ' that becomes opening stock, and SplitData copies rows dated 01-Jan-2025 onward as
-            ' they are.
+            ' example, a split date of 01-Jan-2025 gives 31-Dec-2024 23:59:59: stock and ledger
+            ' postings dated before that become opening rows, and SplitData copies rows dated
+            ' 01-Jan-2025 onward as they are.
             Dim FynEndDate As Date = FyEndDate
             If chkSplitData.Checked Then
                 FynEndDate = dtpSplitDate.Value.Date
@@ -427,7 +429,8 @@ Public Class frmEOY
             pbar.Value += 1
 
             ' Ledger opening balances are carried forward. Each ledger with a Type gets
-            ' SUM(AmountD) minus SUM(AmountC) of the tblAccounts rows whose DrLID is that ledger.
+            ' SUM(AmountD) minus SUM(AmountC) of the tblAccounts rows whose DrLID is that ledger;
+            ' with Split Data, of those dated up to the cut-off above, as SplitData copies the rest.
             sql = "SELECT [LedgerID],[Type] FROM [" & SourceDB & "].[dbo].[tblLedger]"
             rsrec = db.ExcuteSelectQuery(sql, False)
             Application.DoEvents()
@@ -442,7 +445,10 @@ Public Class frmEOY
 
                     If IsDBNull(dr("Type")) = False Then
                         sql = "SELECT SUM([AmountD])- SUM([AmountC]) as Balance FROM [" & SourceDB & "].[dbo].[tblAccounts] WHERE [DrLID]=" & dr("LedgerID").ToString
-                        Dim rs As DataSet = db.ExcuteSelectQuery(sql, False)
+                        If chkSplitData.Checked Then
+                            sql = sql & " AND [TrDate]<=@FynEndDate"
+                        End If
+                        Dim rs As DataSet = db.ExcuteSelectQuery(sql, False, New SqlClient.SqlParameter("@FynEndDate", FynEndDate))
                         For Each ldr As DataRow In rs.Tables(0).Rows
                             If IsDBNull(ldr("Balance")) = False Then
                                 If Val(ldr("Balance")) <> 0 Then
@@ -463,14 +469,14 @@ Public Class frmEOY
                                         DrLID = OBalL
                                     End If
 
-                                    Dim SalesManId As Integer = db.GetMaxID("[AccountID]", "[tblAccounts]")
+                                    Dim SalesManId As Integer = db.GetMaxID("[AccountID]", "[" & DestDB & "].[dbo].[tblAccounts]")
                                     ' Two rows are posted with the same amount, one Dr and one Cr,
                                     ' dated the day after the old year's end. For example, AmountD
                                     ' 1000 and AmountC 400 give 600 on each row, dated 01-Jan-2025
                                     ' when the year ended on 31-Dec-2024.
                                     sql = "INSERT INTO [" & DestDB & "].[dbo].[tblAccounts] ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[AmountD],[VchId],[Set],[SalesManID],[Narration],[CostCenterId]) VALUES(" & SalesManId & "," & "''" & "," & "'" & "OpeningBalance" & "'," & "'" & "OpeningBalance" & "'," & "'" & FyEndDate.Date.AddDays(1) & "'," & DrLID & "," & "'Dr'" & "," & CrLID & "," & "'" & "Opening Balance" & "'," & Amount & "," & OBalL & ",0,0,'',1)"
                                     server.ExecuteQuery(sql)
-                                    SalesManId = db.GetMaxID("[AccountID]", "[tblAccounts]")
+                                    SalesManId = db.GetMaxID("[AccountID]", "[" & DestDB & "].[dbo].[tblAccounts]")
                                     sql = "INSERT INTO [" & DestDB & "].[dbo].[tblAccounts] ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[AmountC],[VchId],[Set],[SalesManID],[Narration],[CostCenterId]) VALUES(" & SalesManId & "," & "''" & "," & "'" & "OpeningBalance" & "'," & "'" & "OpeningBalance" & "'," & "'" & FyEndDate.Date.AddDays(1) & "'," & CrLID & "," & "'Cr'" & "," & DrLID & "," & "'" & "Opening Balance" & "'," & Amount & "," & OBalL & ",0,0,'',1)"
                                     server.ExecuteQuery(sql)
                                 End If
@@ -555,6 +561,10 @@ Public Class frmEOY
         Catch ex As Exception
             pbar.Visible = False
             pb2.Visible = False
+            btnApply.Enabled = True
+            btnClose.Enabled = True
+            Me.Cursor = Cursors.Arrow
+            MsgBox(ex.Message)
             Return True
         End Try
 
@@ -617,6 +627,8 @@ Public Class frmEOY
                 db.ExecuteQuery(sql)
             Next
 
+            sql = "INSERT INTO [" & DestDB & "].[dbo].[tblJournal] SELECT *  FROM [tblJournal] WHERE [VchDate]>=@SplitDate ORDER BY [VchId]"
+            db.ExecuteQuery(sql, New SqlClient.SqlParameter("@SplitDate", tdate))
             sql = "SELECT [VchID]  FROM [tblJournal] WHERE [VchDate]>='" & tdate & "' ORDER BY [VchId]"
             tblData = db.GetDataTable(sql, False)
             For Each dr As DataRow In tblData.Rows
@@ -628,6 +640,10 @@ Public Class frmEOY
             sql = "INSERT INTO [" & DestDB & "].[dbo].[tblAccounts] SELECT *  FROM [tblAccounts] WHERE [TrDate]>='" & tdate & "' ORDER BY [AccountID]"
             db.ExecuteQuery(sql)
         Catch ex As Exception
+            btnApply.Enabled = True
+            btnClose.Enabled = True
+            Me.Cursor = Cursors.Arrow
+            MsgBox(ex.Message)
             Return True
         End Try
         btnApply.Enabled = True

@@ -2,10 +2,11 @@
 """A stand-in for Microsoft SQL Server, for the README's start and the tests: it is not SQL Server.
 
 It speaks the part of TDS 7.4 that Mono's SqlClient uses (PRELOGIN without encryption, LOGIN7, SQL
-batches, attention) on 127.0.0.1 and runs the project's T-SQL in SQLite, one file a database: that
-database's data file (.mdf). Only the T-SQL that the project uses and SQLite does not read is
-translated: three-part names, UPDATE ... FROM ... INNER JOIN, ISNULL, dates, and the RESTORE and
-ALTER DATABASE statements of frmEOY.CreateNewDB. Its list of databases stays in its working folder.
+batches, sp_executesql with NVARCHAR and DATETIME parameters, attention) on 127.0.0.1 and runs the
+project's T-SQL in SQLite, one file a database: that database's data file (.mdf). Only the T-SQL
+that the project uses and SQLite does not read is translated: three-part names, UPDATE ... FROM ...
+INNER JOIN, ISNULL, dates, and the RESTORE and ALTER DATABASE statements of frmEOY.CreateNewDB.
+Its list of databases stays in its working folder.
 
     python3 sqlserver.py [--port N] [script.sql ...]
 
@@ -13,7 +14,7 @@ It runs the scripts (statements split on GO lines or a closing ';'; USE [Db]; ':
 another script), then serves. Run it in the program's working folder: paths are read as Mono reads
 them for the program, a drive path such as C:\\X\\Y.mdf naming a file of that literal name there.
 """
-import argparse, json, os, re, shutil, socketserver, sqlite3, struct, threading
+import argparse, datetime, json, os, re, shutil, socketserver, sqlite3, struct, threading
 
 CATALOG = 'sqlserver.databases.json'  # {name: {"files": [[logical, file], ...], "pending": {}, "online": true}}
 COLLATION = bytes([0x09, 0x04, 0xD0, 0x00, 0x34])  # SQL_Latin1_General_CP1_CI_AS
@@ -123,8 +124,9 @@ def connect(name):
                            isolation_level=None, check_same_thread=False, timeout=30)
 
 
-def execute(conn, current, sql):
-    """Runs one statement; returns (columns, rows) for a result set, else the row count (-1: none)."""
+def execute(conn, current, sql, params={}):
+    """Runs one statement, its parameters named without '@'; returns (columns, rows) for a result
+    set, else the row count (-1: none)."""
     sql = re.sub(r'^\s*--.*$', '', sql, flags=re.M).strip().rstrip(';')
     with lock:
         if server_statement(sql):
@@ -134,7 +136,7 @@ def execute(conn, current, sql):
     for n, f in files.items():
         conn.execute('ATTACH ? AS [%s]' % n.replace(']', ']]'), (f,))
     try:
-        cur = conn.execute(sql)
+        cur = conn.execute(sql, params)
         if cur.description:
             return [d[0] for d in cur.description], cur.fetchall()
         return cur.rowcount
@@ -246,6 +248,8 @@ class Tds(socketserver.BaseRequestHandler):
                 self.login(data)
             elif kind == 0x01:
                 self.batch(data[struct.unpack('<I', data[:4])[0]:].decode('utf-16le'))
+            elif kind == 0x03:
+                self.rpc(data[struct.unpack('<I', data[:4])[0]:])
             elif kind == 0x06:  # attention: each batch has already run to its end
                 self.send(done(0x20))
 
@@ -267,9 +271,30 @@ class Tds(socketserver.BaseRequestHandler):
                   + token(0xAD, b'\x01\x74\x00\x00\x04' + b_varchar('Microsoft SQL Server') + bytes([15, 0, 7, 0xD0]))
                   + done())
 
-    def batch(self, sql):
+    def rpc(self, data):
+        """sp_executesql (proc id 10), as SqlClient sends a command with parameters: the statement,
+        the declarations, then the values."""
+        if data[:4] != b'\xff\xff\x0a\x00':
+            return self.send(error(SqlError('The stand-in runs only sp_executesql.')) + done(2))
+        at, values = 6, []  # after the proc id and the option flags
+        while at < len(data):
+            name = data[at + 1:at + 1 + 2 * data[at]].decode('utf-16le').lstrip('@')
+            at += 2 + 2 * data[at]  # name, status
+            if data[at] == 0xE7:  # NVARCHAR: max length, collation, length, UCS-2 text
+                n = struct.unpack('<H', data[at + 8:at + 10])[0]
+                value, at = data[at + 10:at + 10 + n].decode('utf-16le'), at + 10 + n
+            elif data[at] == 0x6F and data[at + 2] == 8:  # DATETIME: days since 1900, 1/300 seconds
+                days, ticks = struct.unpack('<iI', data[at + 3:at + 11])
+                value = datetime.datetime(1900, 1, 1) + datetime.timedelta(days=days, seconds=ticks / 300)
+                value, at = value.strftime('%Y-%m-%d %H:%M:%S'), at + 11
+            else:
+                return self.send(error(SqlError('The stand-in does not know parameter type 0x%02X.' % data[at])) + done(2))
+            values.append((name, value))
+        self.batch(values[0][1], dict(values[2:]))
+
+    def batch(self, sql, params={}):
         try:
-            answer = execute(self.conn, self.db, sql)
+            answer = execute(self.conn, self.db, sql, params)
             self.send(result(*answer) if isinstance(answer, tuple) else done(0x10 if answer >= 0 else 0, max(answer, 0)))
         except Exception as e:
             self.send(error(e) + done(2))

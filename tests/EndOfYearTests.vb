@@ -114,16 +114,31 @@ Public Class EndOfYearTests
         Assert.Equal({"Anna"}, Rows(db, "SELECT [Name] FROM [tblEmployeeMaster]"))
         ' Item 1 at +10 and item 2 at -5 open on the side that their sign picks; item 3 at 0 gets no row.
         Assert.Equal({"1 10 0 S1", "2 0 5 S2"}, Rows(db, "SELECT [ItemID],[QtyIN],[QtyOut],[SerialNo] FROM [tblStockHistory]"))
-        ' Two opening rows a ledger keep Cash at +700 and Supplier at -700.
-        Assert.Equal({"2 2", "3 2"}, Rows(db, "SELECT [VchId],COUNT(*) FROM [tblAccounts] GROUP BY [VchId]"))
+        ' Two opening rows a ledger, each with its own id, keep Cash at +700 and Supplier at -700.
+        Assert.Equal({"1 2", "2 2", "3 3", "4 3"}, Rows(db, "SELECT [AccountID],[VchId] FROM [tblAccounts]"))
         Assert.Equal({"2 700", "3 -700"}, Rows(db, "SELECT [DrLID],SUM([AmountD])-SUM([AmountC]) FROM [tblAccounts] WHERE [DrLID]>1 GROUP BY [DrLID]"))
         Assert.Equal({code & " " & NextYear & "-01-01 00:00:00 " & NextYear & "-12-31 00:00:00 SHOP_2026"}, Rows(db, "SELECT [CompanyCode],[FyStartDate],[FyEndDate],[EOFCompanyCode] FROM [tblCompanyMaster]"))
         Assert.Contains(code, Rows("TPVSETUP", "SELECT [CompanyCode] FROM [tblCompany]"))
         Assert.True(Directory.Exists("Resources/" & code))
     End Sub
 
+    ' Runs the year end with a column added to the current company's table, so that copying it
+    ' fails: the failure is shown, the company is not registered and the form can run again.
+    Private Sub AssertAFailedCopyIsShown(ByVal f As frmEOY, ByVal table As String, ByVal code As String)
+        Dim source As New clsdbConnect("")
+        source.ExecuteQuery("ALTER TABLE [" & table & "] ADD [Extra] INT")
+        Try
+            f.txtNewCompanyCode.Text = code
+            Assert.NotEqual("End of year completed", Said(Sub() f.btnApply.PerformClick()).Single)
+        Finally
+            source.ExecuteQuery("ALTER TABLE [" & table & "] DROP COLUMN [Extra]")
+        End Try
+        Assert.True(f.btnApply.Enabled And f.btnClose.Enabled)
+        Assert.DoesNotContain(code, Rows("TPVSETUP", "SELECT [CompanyCode] FROM [tblCompany]"))
+    End Sub
+
     <Fact>
-    Public Sub YearEnd_RefusesAUsedCodeAndSaysWhenCreationFails()
+    Public Sub YearEnd_RefusesAUsedCodeAndSaysWhenCreationOrACopyFails()
         Dim f As frmEOY = OpenEndOfYear()
         Dim catalog As String = File.ReadAllText("sqlserver.databases.json")
         f.txtNewCompanyCode.Text = "SHOP_2026"
@@ -135,6 +150,8 @@ Public Class EndOfYearTests
         f.txtNewCompanyCode.Text = "TAKEN_2027"
         Assert.Equal({"Database creation Problem"}, Said(Sub() f.btnApply.PerformClick()))
         Assert.DoesNotContain("TAKEN_2027", Rows("TPVSETUP", "SELECT [CompanyCode] FROM [tblCompany]"))
+
+        AssertAFailedCopyIsShown(f, "tblArea", "AREA_2027")
     End Sub
 
     <Fact>
@@ -162,10 +179,14 @@ Public Class EndOfYearTests
 
         Dim db As String = "TPVSPLIT_2027"
         Assert.Equal({"Opening 1 12 0", "Opening 2 0 5", "Sales 1 0 2"}, Rows(db, "SELECT [VchType],[ItemID],[QtyIN],[QtyOut] FROM [tblStockHistory]"))
-        For Each table As String In {"tblSales", "tblSalesDetails", "tblPurchase", "tblPurchaseDetails", "tblStockJournal", "tblStockJournalDetails", "tblAccountsVoucher", "tblAccountsVoucherDetails", "tblJournalDetails"}
+        For Each table As String In {"tblSales", "tblSalesDetails", "tblPurchase", "tblPurchaseDetails", "tblStockJournal", "tblStockJournalDetails", "tblAccountsVoucher", "tblAccountsVoucherDetails", "tblJournal", "tblJournalDetails"}
             Assert.StartsWith("2", Rows(db, "SELECT * FROM [" & table & "]").Single)
         Next
         Assert.Equal({"5", "6"}, Rows(db, "SELECT [AccountID] FROM [tblAccounts] WHERE [TrType] IS NULL"))
+        ' The postings copied from the split date on are not in the opening balances as well.
+        Assert.Equal({"2 600", "3 -600"}, Rows(db, "SELECT [DrLID],SUM([AmountD])-SUM([AmountC]) FROM [tblAccounts] WHERE [DrLID]>1 AND [TrType]='OpeningBalance' GROUP BY [DrLID]"))
+
+        AssertAFailedCopyIsShown(f, "tblJournalDetails", "SPLIT_2028")
     End Sub
 
     <Fact>
