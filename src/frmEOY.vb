@@ -268,7 +268,7 @@ Public Class frmEOY
                     pb2.Maximum = rsrec.Tables(0).Rows.Count
                     ' Ids for the opening rows are assigned in sequence from this value, one per
                     ' inserted row.
-                    Dim SalesManId As Integer = db.GetMaxID("[StockHisId]", "[" & DestDB & "].[dbo].[tblStockHistory]")
+                    Dim StockHisId As Integer = db.GetMaxID("[StockHisId]", "[" & DestDB & "].[dbo].[tblStockHistory]")
                     For Each dr As DataRow In rsrec.Tables(0).Rows
                         ' A row is skipped only when both sums are null. A single null sum counts
                         ' as 0.
@@ -319,9 +319,9 @@ Public Class frmEOY
 
                                 ' Opening rows are dated at the new year's start and use ItemID as
                                 ' RefId. ExpDate is left empty and VchTypeID is 0.
-                                sql = "INSERT INTO [" & DestDB & "].[dbo].[tblStockHistory]  ([StockHisId],[VchType],[ParentVoucher],[VchDate],[RefId],[ItemID],[BatchId],[BatchType],[BatchCode]" & strSerialNo & "," & QtyIn & "," & FreeQtyIn & ",[PRate],[SRate],[CRate],[MRP],[ExpDate]" & Size & ",[CostCenterId],[VchTypeID],[PValue]) VALUES(" & SalesManId & ",'" & "Opening" & "','" & "Opening" & "','" & dtpFyStartDate.Value.Date & "'," & dr("ItemID") & "," & dr("ItemID") & "," & dr("BatchId") & ",'" & dr("BatchType").ToString.Replace("'", "''") & "','" & dr("BatchCode").ToString.Replace("'", "''") & "'" & SerialNo & "," & Math.Abs(Balance) & "," & Math.Abs(FreeBalance) & "," & Val(dr("PRate")) & "," & Val(dr("SRate")) & "," & Val(dr("CRate")) & "," & Val(dr("MRP")) & "," & "''" & "" & StrSize & "," & Val(dr("CostCenterId")) & ",0," & Val(dr("Value")) & ")"
+                                sql = "INSERT INTO [" & DestDB & "].[dbo].[tblStockHistory]  ([StockHisId],[VchType],[ParentVoucher],[VchDate],[RefId],[ItemID],[BatchId],[BatchType],[BatchCode]" & strSerialNo & "," & QtyIn & "," & FreeQtyIn & ",[PRate],[SRate],[CRate],[MRP],[ExpDate]" & Size & ",[CostCenterId],[VchTypeID],[PValue]) VALUES(" & StockHisId & ",'" & "Opening" & "','" & "Opening" & "','" & dtpFyStartDate.Value.Date & "'," & dr("ItemID") & "," & dr("ItemID") & "," & dr("BatchId") & ",'" & dr("BatchType").ToString.Replace("'", "''") & "','" & dr("BatchCode").ToString.Replace("'", "''") & "'" & SerialNo & "," & Math.Abs(Balance) & "," & Math.Abs(FreeBalance) & "," & Val(dr("PRate")) & "," & Val(dr("SRate")) & "," & Val(dr("CRate")) & "," & Val(dr("MRP")) & "," & "''" & "" & StrSize & "," & Val(dr("CostCenterId")) & ",0," & Val(dr("Value")) & ")"
                                 server.ExecuteQuery(sql)
-                                SalesManId = SalesManId + 1
+                                StockHisId = StockHisId + 1
                                 Application.DoEvents()
                             Else
                                 If dr("BatchType") <> "WS" Then
@@ -350,7 +350,7 @@ Public Class frmEOY
                 server.ExecuteQuery(sql)
 
                 Application.DoEvents()
-                Dim SalesManId As Integer = db.GetMaxID("[StockHisId]", "[" & DestDB & "].[dbo].[tblStockHistory]")
+                Dim StockHisId As Integer = db.GetMaxID("[StockHisId]", "[" & DestDB & "].[dbo].[tblStockHistory]")
                 Try
                     Dim strSerialNo As String = ""
                     If mdlMain.GSerialNo Then
@@ -394,9 +394,9 @@ Public Class frmEOY
                             ' Items whose quantity and free quantity add up to zero get no opening
                             ' row. They are written with Size '<NA>' and cost center 1.
                             If Balance + FreeBalance <> 0 Then
-                                sql = "INSERT INTO [" & DestDB & "].[dbo].[tblStockHistory]([StockHisId],[VchType],[ParentVoucher],[VchDate],[RefId],[ItemID]" & strSerialNo & "," & QtyIn & "," & FreeQtyIn & ",[PRate],[SRate],[CRate],[MRP],[ExpDate],[Size],[CostCenterId],[VchTypeID],[PValue]) VALUES(" & SalesManId & ",'" & "Opening" & "','" & "Opening" & "','" & dtpFyStartDate.Value & "'," & dr("ItemID") & "," & dr("ItemID") & SerialNo & "," & Math.Abs(Balance) & "," & Math.Abs(FreeBalance) & "," & Val(dr("PRate")) & "," & Val(dr("SRate")) & "," & Val(dr("CRate")) & "," & Val(dr("MRP")) & "," & "'','<NA>',1,0," & Val(dr("Value")) & ")"
+                                sql = "INSERT INTO [" & DestDB & "].[dbo].[tblStockHistory]([StockHisId],[VchType],[ParentVoucher],[VchDate],[RefId],[ItemID]" & strSerialNo & "," & QtyIn & "," & FreeQtyIn & ",[PRate],[SRate],[CRate],[MRP],[ExpDate],[Size],[CostCenterId],[VchTypeID],[PValue]) VALUES(" & StockHisId & ",'" & "Opening" & "','" & "Opening" & "','" & dtpFyStartDate.Value & "'," & dr("ItemID") & "," & dr("ItemID") & SerialNo & "," & Math.Abs(Balance) & "," & Math.Abs(FreeBalance) & "," & Val(dr("PRate")) & "," & Val(dr("SRate")) & "," & Val(dr("CRate")) & "," & Val(dr("MRP")) & "," & "'','<NA>',1,0," & Val(dr("Value")) & ")"
                                 server.ExecuteQuery(sql)
-                                SalesManId = SalesManId + 1
+                                StockHisId = StockHisId + 1
                                 Application.DoEvents()
                             End If
 
@@ -469,15 +469,15 @@ Public Class frmEOY
                                         DrLID = OBalL
                                     End If
 
-                                    Dim SalesManId As Integer = db.GetMaxID("[AccountID]", "[" & DestDB & "].[dbo].[tblAccounts]")
+                                    Dim AccountID As Integer = db.GetMaxID("[AccountID]", "[" & DestDB & "].[dbo].[tblAccounts]")
                                     ' Two rows are posted with the same amount, one Dr and one Cr,
                                     ' dated the day after the old year's end. For example, AmountD
                                     ' 1000 and AmountC 400 give 600 on each row, dated 01-Jan-2025
                                     ' when the year ended on 31-Dec-2024.
-                                    sql = "INSERT INTO [" & DestDB & "].[dbo].[tblAccounts] ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[AmountD],[VchId],[Set],[SalesManID],[Narration],[CostCenterId]) VALUES(" & SalesManId & "," & "''" & "," & "'" & "OpeningBalance" & "'," & "'" & "OpeningBalance" & "'," & "'" & FyEndDate.Date.AddDays(1) & "'," & DrLID & "," & "'Dr'" & "," & CrLID & "," & "'" & "Opening Balance" & "'," & Amount & "," & OBalL & ",0,0,'',1)"
+                                    sql = "INSERT INTO [" & DestDB & "].[dbo].[tblAccounts] ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[AmountD],[VchId],[Set],[SalesManID],[Narration],[CostCenterId]) VALUES(" & AccountID & "," & "''" & "," & "'" & "OpeningBalance" & "'," & "'" & "OpeningBalance" & "'," & "'" & FyEndDate.Date.AddDays(1) & "'," & DrLID & "," & "'Dr'" & "," & CrLID & "," & "'" & "Opening Balance" & "'," & Amount & "," & OBalL & ",0,0,'',1)"
                                     server.ExecuteQuery(sql)
-                                    SalesManId = db.GetMaxID("[AccountID]", "[" & DestDB & "].[dbo].[tblAccounts]")
-                                    sql = "INSERT INTO [" & DestDB & "].[dbo].[tblAccounts] ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[AmountC],[VchId],[Set],[SalesManID],[Narration],[CostCenterId]) VALUES(" & SalesManId & "," & "''" & "," & "'" & "OpeningBalance" & "'," & "'" & "OpeningBalance" & "'," & "'" & FyEndDate.Date.AddDays(1) & "'," & CrLID & "," & "'Cr'" & "," & DrLID & "," & "'" & "Opening Balance" & "'," & Amount & "," & OBalL & ",0,0,'',1)"
+                                    AccountID = db.GetMaxID("[AccountID]", "[" & DestDB & "].[dbo].[tblAccounts]")
+                                    sql = "INSERT INTO [" & DestDB & "].[dbo].[tblAccounts] ([AccountID],[VchNo],[TrType],[ParentVoucher],[TrDate],[DrLID],[DrCr],[CrLID],[Particulars],[AmountC],[VchId],[Set],[SalesManID],[Narration],[CostCenterId]) VALUES(" & AccountID & "," & "''" & "," & "'" & "OpeningBalance" & "'," & "'" & "OpeningBalance" & "'," & "'" & FyEndDate.Date.AddDays(1) & "'," & CrLID & "," & "'Cr'" & "," & DrLID & "," & "'" & "Opening Balance" & "'," & Amount & "," & OBalL & ",0,0,'',1)"
                                     server.ExecuteQuery(sql)
                                 End If
                             End If
