@@ -125,14 +125,10 @@ Public Class frmEOY
             sql = "ALTER DATABASE [TPVTEMP] SET OFFLINE WITH ROLLBACK IMMEDIATE"
             server.ExecuteQuery(sql)
 
-            Dim BackUpDataFileMove As String = "C:\TSDATA\SQLData\TPVTEMP.mdf"
-            Dim SourceDatFileMove As String = "C:\TSDATA\SQLData\" & DestCompany & ".mdf"
             ' These are plain local file moves, so this only works when this program runs on the
             ' machine that holds C:\TSDATA\SQLData.
-            IO.File.Move(BackUpDataFileMove, SourceDatFileMove)
-            BackUpDataFileMove = "C:\TSDATA\SQLData\TPVTEMP_log.ldf"
-            SourceDatFileMove = "C:\TSDATA\SQLData\" & DestCompany & "_log.ldf"
-            IO.File.Move(BackUpDataFileMove, SourceDatFileMove)
+            IO.File.Move(BackUpDataFile, "C:\TSDATA\SQLData\" & DestCompany & ".mdf")
+            IO.File.Move(BackUpLogfile, "C:\TSDATA\SQLData\" & DestCompany & "_log.ldf")
 
             sql = "ALTER DATABASE [TPVTEMP] SET ONLINE"
             server.ExecuteQuery(sql)
